@@ -79,4 +79,44 @@ Public Class Form1Tests
             Assert.Equal({"Chapas", "Sobras", "Outra"}, CType(form.Controls("clbAbas"), CheckedListBox).Items.Cast(Of String)())
         End Using
     End Sub
+
+    <Fact>
+    Sub GerarDxfEscrevePecasDisponiveisDasAbasMarcadas()
+        ' File names follow the current culture: in pt-BR, 1250.5 reads "1250,5". The DXF keeps the dot.
+        Dim cultura = CultureInfo.CurrentCulture
+        CultureInfo.CurrentCulture = New CultureInfo("pt-BR")
+        Try
+            Using form As New Form1
+                form.Show()
+                Clicar(form, "btnAbrir")
+                Dim abas = CType(form.Controls("clbAbas"), CheckedListBox)
+                abas.SetItemChecked(0, True)
+                abas.SetItemChecked(1, True)
+                Assert.Equal({"Arquivos DXF gerados com sucesso!"}, Clicar(form, "btnGerar"))
+            End Using
+        Finally
+            CultureInfo.CurrentCulture = cultura
+        End Try
+        Dim pastaBase = Path.Combine(pasta, "00 - RELACAO DE RETALHOS")
+        Assert.Equal({
+            "Chapas/BOA/[COD-101]-BOA-[2500x1200]-[3,00m²]-L202401.dxf",
+            "Chapas/RANHURADA/[COD-102]-RISCADA-[1250,5x800]-[1,00m²]-L7.dxf",
+            "Sobras/BOA/[COD-201]-BOA-[300x200]-[0,06m²]-L9.dxf"},
+            Directory.GetFiles(pastaBase, "*", SearchOption.AllDirectories).Select(Function(f) f.Substring(pastaBase.Length + 1)).OrderBy(Function(f) f, StringComparer.Ordinal))
+        Assert.Equal(String.Join(vbCrLf, "0", "SECTION", "2", "ENTITIES", "0", "LWPOLYLINE", "8", "0", "90", "4", "70", "1",
+                                 "10", "0.0", "20", "0.0", "10", "1250.5", "20", "0.0", "10", "1250.5", "20", "800", "10", "0.0", "20", "800",
+                                 "0", "ENDSEC", "0", "EOF"),
+                     File.ReadAllText(Path.Combine(pastaBase, "Chapas/RANHURADA/[COD-102]-RISCADA-[1250,5x800]-[1,00m²]-L7.dxf")))
+    End Sub
+
+    <Fact>
+    Sub GerarDxfSemArquivoOuSemAbaAvisaENaoEscreve()
+        Using form As New Form1
+            form.Show()
+            Assert.Equal({"Abra um arquivo do Excel primeiro."}, Clicar(form, "btnGerar"))
+            Clicar(form, "btnAbrir")
+            Assert.Equal({"Selecione ao menos uma aba."}, Clicar(form, "btnGerar"))
+        End Using
+        Assert.Equal({"retalhos.xlsx"}, Directory.GetFileSystemEntries(pasta).Select(AddressOf Path.GetFileName))
+    End Sub
 End Class
