@@ -8,7 +8,7 @@ Imports System.IO.Compression
 Module PlanilhaDeTeste
     Sub Gravar(caminho As String, ParamArray abas() As (Nome As String, Linhas As Object()()))
         Const ns = "http://schemas.openxmlformats.org/spreadsheetml/2006/main"
-        Dim livro = "", relacoes = ""
+        Dim livro = "", relacoes = "<Relationship Id=""s"" Type=""http://schemas.openxmlformats.org/officeDocument/2006/relationships/styles"" Target=""styles.xml""/>"
         Using zip = ZipFile.Open(caminho, ZipArchiveMode.Create)
             For i = 1 To abas.Length
                 livro &= $"<sheet name=""{abas(i - 1).Nome}"" sheetId=""{i}"" r:id=""r{i}""/>"
