@@ -86,6 +86,8 @@ Public Class Form1
 
                     ' Nome do arquivo
                     Dim nomeArquivo = $"[COD-{cod}]-{qualidade}-[{larg}x{alt_val}]-[{areaStr}]-{lote.Replace(" ", "")}.dxf"
+                    ' Caracteres que não valem em nome de arquivo (como / ou :) viram "_"
+                    nomeArquivo = String.Join("_", nomeArquivo.Split(Path.GetInvalidFileNameChars()))
                     Dim caminhoArquivo = Path.Combine(pastaQualidade, nomeArquivo)
 
                     ' Gerar DXF

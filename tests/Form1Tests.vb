@@ -19,7 +19,7 @@ Public Class Form1Tests
                 Linha("104", "L7", "BOA", "?", 600.0, "DISPONÍVEL"),
                 Linha(Nothing, "L7", "BOA", 500.0, 500.0, "DISPONÍVEL"),
                 Linha("105", "L7", "BOA", 500.0, 500.0, "DISPONÍVEL")}),
-            ("Sobras", {Nothing, Nothing, Nothing, Linha("201", "L9", "BOA", 300.0, 200.0, "disponível")}),
+            ("Sobras", {Nothing, Nothing, Nothing, Linha("201", "L9", "BOA", 300.0, 200.0, "disponível"), Linha("202", "12/2024", "BOA", 300.0, 200.0, "DISPONÍVEL")}),
             ("Outra", {Nothing, Nothing, Nothing, Linha("301", "L9", "BOA", 300.0, 200.0, "DISPONÍVEL")}))
     End Sub
 
@@ -101,7 +101,8 @@ Public Class Form1Tests
         Assert.Equal({
             "Chapas/BOA/[COD-101]-BOA-[2500x1200]-[3,00m²]-L202401.dxf",
             "Chapas/RANHURADA/[COD-102]-RISCADA-[1250,5x800]-[1,00m²]-L7.dxf",
-            "Sobras/BOA/[COD-201]-BOA-[300x200]-[0,06m²]-L9.dxf"},
+            "Sobras/BOA/[COD-201]-BOA-[300x200]-[0,06m²]-L9.dxf",
+            "Sobras/BOA/[COD-202]-BOA-[300x200]-[0,06m²]-12_2024.dxf"},
             Directory.GetFiles(pastaBase, "*", SearchOption.AllDirectories).Select(Function(f) f.Substring(pastaBase.Length + 1)).OrderBy(Function(f) f, StringComparer.Ordinal))
         Assert.Equal(String.Join(vbCrLf, "0", "SECTION", "2", "ENTITIES", "0", "LWPOLYLINE", "8", "0", "90", "4", "70", "1",
                                  "10", "0.0", "20", "0.0", "10", "1250.5", "20", "0.0", "10", "1250.5", "20", "800", "10", "0.0", "20", "800",
