@@ -35,6 +35,12 @@ Public Class Form1
             Return
         End If
 
+        ' Um "Gerar DXF" anterior fechou o Excel: abre a planilha de novo
+        If wbExcel Is Nothing Then
+            appExcel = New Excel.Application
+            wbExcel = appExcel.Workbooks.Open(caminhoArquivoExcel)
+        End If
+
         Dim pastaBase = Path.Combine(Path.GetDirectoryName(caminhoArquivoExcel), "00 - RELACAO DE RETALHOS")
         If Not Directory.Exists(pastaBase) Then Directory.CreateDirectory(pastaBase)
 

@@ -84,6 +84,7 @@ Public Class Form1Tests
     Sub GerarDxfEscrevePecasDisponiveisDasAbasMarcadas()
         ' File names follow the current culture: in pt-BR, 1250.5 reads "1250,5". The DXF keeps the dot.
         Dim cultura = CultureInfo.CurrentCulture
+        Dim pastaBase = Path.Combine(pasta, "00 - RELACAO DE RETALHOS")
         CultureInfo.CurrentCulture = New CultureInfo("pt-BR")
         Try
             Using form As New Form1
@@ -93,11 +94,13 @@ Public Class Form1Tests
                 abas.SetItemChecked(0, True)
                 abas.SetItemChecked(1, True)
                 Assert.Equal({"Arquivos DXF gerados com sucesso!"}, Clicar(form, "btnGerar"))
+                ' A second click, without opening the workbook again, writes the files anew.
+                Directory.Delete(pastaBase, True)
+                Assert.Equal({"Arquivos DXF gerados com sucesso!"}, Clicar(form, "btnGerar"))
             End Using
         Finally
             CultureInfo.CurrentCulture = cultura
         End Try
-        Dim pastaBase = Path.Combine(pasta, "00 - RELACAO DE RETALHOS")
         Assert.Equal({
             "Chapas/BOA/[COD-101]-BOA-[2500x1200]-[3,00m²]-L202401.dxf",
             "Chapas/RANHURADA/[COD-102]-RISCADA-[1250,5x800]-[1,00m²]-L7.dxf",
