@@ -13,6 +13,7 @@ Public Class Form1
             caminhoArquivoExcel = ofd.FileName
             lblArquivo.Text = "Arquivo: " & Path.GetFileName(caminhoArquivoExcel)
 
+            FecharExcel()
             appExcel = New Excel.Application
             wbExcel = appExcel.Workbooks.Open(caminhoArquivoExcel)
 
@@ -142,6 +143,16 @@ Public Class Form1
             MessageBox.Show("Erro ao fechar o Excel: " & ex.Message, "Erro", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 
+    End Sub
+
+    ' Fecha a planilha e o Excel abertos antes, ao abrir outra planilha ou fechar a janela
+    Private Sub FecharExcel()
+        If wbExcel IsNot Nothing Then wbExcel.Close(False) : ReleaseComObject(wbExcel) : wbExcel = Nothing
+        If appExcel IsNot Nothing Then appExcel.Quit() : ReleaseComObject(appExcel) : appExcel = Nothing
+    End Sub
+
+    Private Sub Form1_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+        FecharExcel()
     End Sub
 
     ''' <summary>
