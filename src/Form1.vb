@@ -45,12 +45,14 @@ Public Class Form1
         Dim pastaBase = Path.Combine(Path.GetDirectoryName(caminhoArquivoExcel), "00 - RELACAO DE RETALHOS")
         If Not Directory.Exists(pastaBase) Then Directory.CreateDirectory(pastaBase)
 
+        Dim abasComErro As Integer = 0
         For Each abaNome As String In clbAbas.CheckedItems
             Dim ws As Excel.Worksheet = Nothing
             Try
                 ws = wbExcel.Sheets(abaNome)
             Catch ex As Exception
-                MessageBox.Show("Erro ao acessar aba: " & abaNome, "Erro", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show("Erro ao acessar aba: " & abaNome & vbCrLf & ex.Message, "Erro", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                abasComErro += 1
                 Continue For
             End Try
 
@@ -124,7 +126,7 @@ Public Class Form1
             End While
         Next
 
-        MessageBox.Show("Arquivos DXF gerados com sucesso!", "Sucesso", MessageBoxButtons.OK, MessageBoxIcon.Information)
+        If abasComErro = 0 Then MessageBox.Show("Arquivos DXF gerados com sucesso!", "Sucesso", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
         ' Fechar Excel corretamente
         Try
