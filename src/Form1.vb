@@ -88,8 +88,8 @@ Public Class Form1
                     Dim areaStr As String = Format(area, "0.00") & "m²"
 
                     ' Define subpasta da qualidade
-                    Dim subQualidade = If(qualidade = "BOA", "BOA", "RANHURADA")
                     ' Any quality other than "BOA", including blank, goes to RANHURADA.
+                    Dim subQualidade = If(qualidade = "BOA", "BOA", "RANHURADA")
                     Dim pastaQualidade = Path.Combine(pastaAba, subQualidade)
                     If Not Directory.Exists(pastaQualidade) Then Directory.CreateDirectory(pastaQualidade)
 
@@ -100,10 +100,10 @@ Public Class Form1
                     Dim caminhoArquivo = Path.Combine(pastaQualidade, nomeArquivo)
 
                     ' Gerar DXF
-                    Dim largDxf As String = larg.ToString(Globalization.CultureInfo.InvariantCulture)
                     ' Invariant culture keeps a dot as the decimal separator in the DXF. The
                     ' file name above uses the current culture, so 1250.5 may appear there as
                     ' "1250,5".
+                    Dim largDxf As String = larg.ToString(Globalization.CultureInfo.InvariantCulture)
                     Dim altDxf As String = alt_val.ToString(Globalization.CultureInfo.InvariantCulture)
                     ' The DXF has only an ENTITIES section: one closed LWPOLYLINE (code 70 =
                     ' 1) on layer 0 with 4 vertices (code 90). Codes 10/20 are X/Y, and the
